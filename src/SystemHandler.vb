@@ -32,6 +32,7 @@ Public Class SystemHandler
     Public Function FindTopLevelWindows(ByRef hwnd As Integer)
         Dim child As Integer = GetWindow(GetDesktopWindow(), GW_CHILD)
         Dim wndCollection As New Collection()
+        hwnd = child
 
         Do While hwnd <> 0
             If IsVisibleTopWnd(hwnd) Then
