@@ -81,7 +81,7 @@ Public Class SystemHandler
         ' GetWindowText copies at most cch-1 characters plus a null and returns the count copied.
         ' For "Notepad": length 7, cch 8, returns 7. A failed call returns 0, giving an empty
         ' string.
-        Dim actChars As Integer = GetWindowText(hwnd, strWindowText, lenString)
+        Dim actChars As Integer = GetWindowText(hwnd, strWindowText, Math.Min(lenString, MAXCLASSLEN))
 
         ' Return the string.
         Return strWindowText.Substring(0, actChars)

@@ -23,6 +23,7 @@ Public Class SystemHandlerTests
     Public Sub FindTopLevelWindowsListsVisibleTitledUnownedWindows()
         Dim notepad As Long = OpenWindow("Notepad", True)
         Dim calculator As Long = OpenWindow("Calculator", True)
+        Dim longTitled As Long = OpenWindow(New String("x"c, 600), True)
         Dim untitled As Long = OpenWindow(Nothing, True)
         Dim unmapped As Long = OpenWindow("Hidden", False)
         Dim owned As Long = OpenWindow("Owned", True)
@@ -38,6 +39,7 @@ Public Class SystemHandlerTests
 
         Assert.Equal("Notepad", found(notepad))
         Assert.Equal("Calculator", found(calculator))
+        Assert.Equal(New String("x"c, 499), found(longTitled))
         For Each rejected As Long In {untitled, unmapped, owned, programManager}
             Assert.False(found.ContainsKey(rejected))
         Next
