@@ -30,9 +30,8 @@ Public Class SystemHandler
     Public Const GW_CHILD As Short = 5
 
     Public Function FindTopLevelWindows(ByRef hwnd As Integer)
-        Dim child As Integer = GetWindow(GetDesktopWindow(), GW_CHILD)
         Dim wndCollection As New Collection()
-        hwnd = child
+        hwnd = GetWindow(GetDesktopWindow(), GW_CHILD)
 
         Do While hwnd <> 0
             If IsVisibleTopWnd(hwnd) Then
