@@ -62,7 +62,7 @@ Public Class SystemHandler
     Private Function IsVisibleTopWnd(ByRef hwnd As Integer) As Boolean
         ' AndAlso stops at the first failed test, so untitled windows are rejected before the
         ' other calls. A GW_OWNER result of 0 means the window has no owner.
-        If Not WindowTextFromWnd(hwnd).Equals(String.Empty) AndAlso IsWindowVisible(hwnd) AndAlso [GetWindow](hwnd, GW_OWNER).Equals(0) Then
+        If Not WindowTextFromWnd(hwnd).Equals(String.Empty) AndAlso IsWindowVisible(hwnd) AndAlso GetWindow(hwnd, GW_OWNER).Equals(0) Then
             Return True
         End If
         Return False
