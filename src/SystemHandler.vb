@@ -70,17 +70,17 @@ Public Class SystemHandler
 
     ' See if we can find text of window.
     Private Function WindowTextFromWnd(hwnd As Integer) As String
-        Const MAXCLASSLEN As Integer = 500
+        Const MAXTEXTLEN As Integer = 500
 
         ' Make a buffer to hold the string.
         Dim lenString As Integer = GetWindowTextLength(hwnd) + 1
 
         ' Get the string.
-        Dim strWindowText As New String(ChrW(0), MAXCLASSLEN)
+        Dim strWindowText As New String(ChrW(0), MAXTEXTLEN)
         ' GetWindowText copies at most cch-1 characters plus a null and returns the count copied.
         ' For "Notepad": length 7, cch 8, returns 7. A failed call returns 0, giving an empty
         ' string.
-        Dim actChars As Integer = GetWindowText(hwnd, strWindowText, Math.Min(lenString, MAXCLASSLEN))
+        Dim actChars As Integer = GetWindowText(hwnd, strWindowText, Math.Min(lenString, MAXTEXTLEN))
 
         ' Return the string.
         Return strWindowText.Substring(0, actChars)
